@@ -99,16 +99,16 @@ Public Class ModuleTests
     End Sub
 
     <Fact>
-    Public Sub OpeningAWatchedContactHidesAndSavesItOnceAutoHideIsOn()
+    Public Sub AWatchedContactIsHiddenAndSavedOnceAutoHideIsOn()
         m_hfn.YSExplorerOpen(New Explorer)
         Dim contact As New ContactItem With {.Parent = m_contacts, .BusinessFaxNumber = "555"}
-        m_engine.CloseInspector(m_engine.OpenItem(contact))
+        Dim inspector As Inspector = m_engine.OpenItem(contact)
         Assert.Equal("555", contact.BusinessFaxNumber)
         Store("EnableAutoHide", "1")
-        Dim inspector As Inspector = m_engine.OpenItem(contact)
+        m_engine.CloseInspector(inspector)
         Assert.Equal("Fax:555", contact.BusinessFaxNumber)
         Assert.Equal(1, contact.SaveCount)
-        m_engine.CloseInspector(inspector)
+        m_engine.OpenItem(contact)
         Assert.Equal(1, contact.SaveCount)
     End Sub
 
