@@ -11,11 +11,12 @@ Public Class CLog
         Dim folder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), _
                                             YSUtil_GetAppTitle())
         Directory.CreateDirectory(folder)
+        Dim logFile As String = Path.Combine(folder, section & ".log")
         Dim line As String = Now.ToString("yyyy-MM-dd HH:mm:ss") & " " & title & ": " & msg & Environment.NewLine
         If overwriteMode Then
-            File.WriteAllText(Path.Combine(folder, section & ".log"), line)
+            File.WriteAllText(logFile, line)
         Else
-            File.AppendAllText(Path.Combine(folder, section & ".log"), line)
+            File.AppendAllText(logFile, line)
         End If
     End Sub
 

@@ -78,12 +78,7 @@ Namespace ElnetoInterfaceEngine
                 ByVal appTitle As String, ByVal section As String) As Integer Implements IEngineAPI.YSSubscribeToMultipleItemEvents
             m_subscriptions.Add(New Subscription With {.Subscriber = CType(theModule, IModuleAPI), .Selector = selector, _
                                 .AppTitle = appTitle, .Section = section})
-            For i As Integer = 1 To CInt(GetSetting(appTitle, section, "FolderCount", "0"))
-                If m_olApp.GetNamespace("MAPI").GetFolderFromID(GetSetting(appTitle, section, "FolderEntryId" & i), _
-                        GetSetting(appTitle, section, "FolderStoreId" & i)) Is Nothing Then
-                    Return -2
-                End If
-            Next
+            If ListedFolders(appTitle, section).Any(Function(f) FolderOf(f) Is Nothing) Then Return -2
             Return 0
         End Function
 
@@ -107,17 +102,22 @@ Namespace ElnetoInterfaceEngine
             Dim folder As MAPIFolder = TryCast(item, ContactItem)?.Parent
             If folder Is Nothing Then Return
             For Each s As Subscription In m_subscriptions.ToArray()
-                If s.Selector = selector Then
-                    For i As Integer = 1 To CInt(GetSetting(s.AppTitle, s.Section, "FolderCount", "0"))
-                        If GetSetting(s.AppTitle, s.Section, "FolderEntryId" & i) = folder.EntryID And _
-                                GetSetting(s.AppTitle, s.Section, "FolderStoreId" & i) = folder.StoreID Then
-                            s.Subscriber.YSItemEvent(selector, item, False, folder.EntryID, folder.StoreID)
-                            Exit For
-                        End If
-                    Next
+                If s.Selector = selector AndAlso ListedFolders(s.AppTitle, s.Section).Any(Function(f) FolderOf(f) Is folder) Then
+                    s.Subscriber.YSItemEvent(selector, item, False, folder.EntryID, folder.StoreID)
                 End If
             Next
         End Sub
+
+        ''' <summary>The entry id and store id of each folder that the settings section lists.</summary>
+        Private Iterator Function ListedFolders(ByVal appTitle As String, ByVal section As String) As IEnumerable(Of String())
+            For i As Integer = 1 To CInt(GetSetting(appTitle, section, "FolderCount", "0"))
+                Yield {GetSetting(appTitle, section, "FolderEntryId" & i), GetSetting(appTitle, section, "FolderStoreId" & i)}
+            Next
+        End Function
+
+        Private Function FolderOf(ByVal ids As String()) As MAPIFolder
+            Return m_olApp.GetNamespace("MAPI").GetFolderFromID(ids(0), ids(1))
+        End Function
 
         Public Function YSAddButtonInspector(ByVal theModule As Object, ByVal buttonId As Integer, ByVal faceId As Integer, _
                 ByVal tooltip As String, ByVal beginGroup As Boolean, ByVal inspector As Inspector, _
