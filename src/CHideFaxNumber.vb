@@ -112,7 +112,7 @@ L0:
         Exit Function
 L0:
 
-        YSUtil_MsgBox("Error ocurred during shutdown.  Reason: " & Err.Description, MsgBoxResult.Ok, "HideFaxNumber.YSShutdown")
+        YSUtil_MsgBox("Error ocurred during shutdown.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "HideFaxNumber.YSShutdown")
     End Function
 
     Private Sub EnsureDefaultSettings()
@@ -203,7 +203,7 @@ L0:
         Return "noerror"
 L0:
 
-        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "HideFaxNumber.SendMessage")
+        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "HideFaxNumber.SendMessage")
     End Function
 
     Private Function YSExplorerOpen(ByVal explorer As Outlook.Explorer) As Integer Implements IModuleAPI.YSExplorerOpen
@@ -298,7 +298,7 @@ L0:
 
         Exit Function
 L0:
-        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "HideFaxNumber.YSInspectorClose")
+        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "HideFaxNumber.YSInspectorClose")
         item = Nothing
         Err.Clear()
     End Function

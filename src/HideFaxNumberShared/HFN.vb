@@ -90,7 +90,7 @@ Public Module HFN
 
 procError:
         sts = "Error occurred.  Reason: " & Err.Description
-        YSUtil_MsgBox(sts, vbOK, "HideFaxNumber.WriteProp")
+        YSUtil_MsgBox(sts, vbOKOnly, "HideFaxNumber.WriteProp")
         Exit Function
 
     End Function
@@ -211,9 +211,11 @@ procError:
         If includeThis Then
             If fShow Then
                 If Left(olContactItem.Email2Address, emailPrefixLen) = emailPrefix Then
-                    numLen = Len(olContactItem.Email2DisplayName) - emailPrefixLen
-                    olContactItem.Email2DisplayName = _
-                        Mid(olContactItem.Email2DisplayName, emailPrefixLen + 1, numLen)
+                    If Left(olContactItem.Email2DisplayName, emailPrefixLen) = emailPrefix Then
+                        numLen = Len(olContactItem.Email2DisplayName) - emailPrefixLen
+                        olContactItem.Email2DisplayName = _
+                            Mid(olContactItem.Email2DisplayName, emailPrefixLen + 1, numLen)
+                    End If
                     numLen = Len(olContactItem.Email2Address) - emailPrefixLen
                     olContactItem.Email2Address = _
                         Mid(olContactItem.Email2Address, emailPrefixLen + 1, numLen)
@@ -241,9 +243,11 @@ procError:
                 ixLine = 51
                 If Left(olContactItem.Email3Address, emailPrefixLen) = emailPrefix Then
                     ixLine = 52
-                    numLen = Len(olContactItem.Email3DisplayName) - emailPrefixLen
-                    olContactItem.Email3DisplayName = _
-                        Mid(olContactItem.Email3DisplayName, emailPrefixLen + 1, numLen)
+                    If Left(olContactItem.Email3DisplayName, emailPrefixLen) = emailPrefix Then
+                        numLen = Len(olContactItem.Email3DisplayName) - emailPrefixLen
+                        olContactItem.Email3DisplayName = _
+                            Mid(olContactItem.Email3DisplayName, emailPrefixLen + 1, numLen)
+                    End If
                     ixLine = 53
                     numLen = Len(olContactItem.Email3Address) - emailPrefixLen
                     olContactItem.Email3Address = _
@@ -280,7 +284,7 @@ procError:
             YSUtil_MsgBox(sts, Nothing, "HideFaxNumber.ShowHideFaxOneContactMethodPrefix")
         Else
             sts = "Error occurred at " & ixLine & ".  Reason: " & Err.Description
-            YSUtil_MsgBox(sts, vbOK, "HideFaxNumber.ShowHideFaxOneContactMethodPrefix")
+            YSUtil_MsgBox(sts, vbOKOnly, "HideFaxNumber.ShowHideFaxOneContactMethodPrefix")
         End If
         ' Err.Clear and the -1 return keep the error from reaching the caller. Fields handled
         ' before the failing step stay changed.
@@ -594,7 +598,7 @@ procError:
             YSUtil_MsgBox(sts, Nothing, "HideFaxNumber.ShowHideFaxOneContactMethodHidden")
         Else
             sts = "Error occurred at " & ixLine & ".  Reason: " & Err.Description
-            YSUtil_MsgBox(sts, vbOK, "HideFaxNumber.ShowHideFaxOneContactMethodHidden")
+            YSUtil_MsgBox(sts, vbOKOnly, "HideFaxNumber.ShowHideFaxOneContactMethodHidden")
         End If
         ShowHideFaxOneContactMethodHidden = -1
         Err.Clear()
