@@ -100,10 +100,10 @@ L0:
 
     Private Function YSShutdown() As Integer Implements IModuleAPI.YSShutdown
         On Error GoTo L0
-        Dim x As Redemption.MAPIUtils
-        x = CType(CreateObject("SSOutlook.SSMAPIUtils"), Redemption.MAPIUtils)
-        x.Cleanup()
-        x = Nothing
+        Dim mapiUtils As Redemption.MAPIUtils
+        mapiUtils = CType(CreateObject("SSOutlook.SSMAPIUtils"), Redemption.MAPIUtils)
+        mapiUtils.Cleanup()
+        mapiUtils = Nothing
 
         Dim loggingObj As New CLog
         loggingObj.SaveMessage("HideFaxNumber", "Shutdown", "HideFaxNumber is stopping", False)
@@ -246,11 +246,11 @@ L0:
     End Function
 
     Private Function YSInspectorOpen(ByVal inspector As Outlook.Inspector) As Integer Implements IModuleAPI.YSInspectorOpen
-        Dim top As Integer
+        Dim buttonWanted As Integer
         ' If the setting was never written, the default "1" shows the buttons. Only "0" suppresses
         ' them.
-        top = CInt(GetSetting(YSUtil_GetAppTitle, "HideFaxNumber", "InspectorButtonWanted", "1"))
-        If top = 0 Then
+        buttonWanted = CInt(GetSetting(YSUtil_GetAppTitle, "HideFaxNumber", "InspectorButtonWanted", "1"))
+        If buttonWanted = 0 Then
             Exit Function
         End If
 
