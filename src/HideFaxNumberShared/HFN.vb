@@ -24,7 +24,6 @@ Public Module HFN
     ''' "&lt;/" at 30, so Mid takes 30 - 22 = 8 characters from 22, giving "555-1234".
     ''' </summary>
     Private Function ReadProp(ByRef olContactItem As ContactItem, ByRef userPropertyName As String) As String
-        Dim sts As String
         Dim ixStart As Integer
         Dim ixEnd As Integer
         Dim strProps As String
@@ -41,8 +40,7 @@ Public Module HFN
             ixStart = InStr(ixEnd + 1, strProps, "</", CompareMethod.Text)
             ' There is no handler here. A tag with no later "</" gives a negative length, Mid
             ' raises, and the error reaches the caller's procError.
-            sts = Mid$(strProps, ixEnd + 1, ixStart - (ixEnd + 1))
-            ReadProp = sts
+            ReadProp = Mid$(strProps, ixEnd + 1, ixStart - (ixEnd + 1))
         End If
 
     End Function
@@ -60,8 +58,6 @@ Public Module HFN
         Dim ixEnd As Integer
         Dim strProps As String
         Dim compName As String
-        Dim newText As String
-        Dim strTags As String
 
         On Error GoTo procError
 
@@ -76,12 +72,10 @@ Public Module HFN
             ' Keeps everything up to and including ">" and from "</" on, so only the value
             ' changes. Example: writing "2" into "<SSHomeFaxNumber>1</SSHomeFaxNumber>" gives
             ' "<SSHomeFaxNumber>2</SSHomeFaxNumber>".
-            newText = Left(strProps, ixEnd) & userPropertyValue & Mid(strProps, ixStart)
-            strProps = newText
+            strProps = Left(strProps, ixEnd) & userPropertyValue & Mid(strProps, ixStart)
         Else
             'Overwrite or add the property
-            strTags = strProps & "<" & userPropertyName & ">" & userPropertyValue & "</" & userPropertyName & ">"
-            strProps = strTags
+            strProps = strProps & "<" & userPropertyName & ">" & userPropertyValue & "</" & userPropertyName & ">"
         End If
         olContactItem.GovernmentIDNumber = strProps
 
@@ -281,7 +275,7 @@ procError:
             sts = "Error occurred in show-hide fax.  LastLineNumber: " & ixLine _
                     & "  Contact: " & olContactItem.FullNameAndCompany _
                     & "  Reason: " & Err.Description
-            YSUtil_MsgBox(sts, Nothing, "HideFaxNumber.ShowHideFaxOneContactMethodPrefix")
+            YSUtil_MsgBox(sts, vbOKOnly, "HideFaxNumber.ShowHideFaxOneContactMethodPrefix")
         Else
             sts = "Error occurred at " & ixLine & ".  Reason: " & Err.Description
             YSUtil_MsgBox(sts, vbOKOnly, "HideFaxNumber.ShowHideFaxOneContactMethodPrefix")
@@ -595,7 +589,7 @@ procError:
             sts = "Error occurred in show-hide fax.  LastLineNumber: " & ixLine _
                     & "  Contact: " & olContactItem.FullNameAndCompany _
                     & "  Reason: " & Err.Description
-            YSUtil_MsgBox(sts, Nothing, "HideFaxNumber.ShowHideFaxOneContactMethodHidden")
+            YSUtil_MsgBox(sts, vbOKOnly, "HideFaxNumber.ShowHideFaxOneContactMethodHidden")
         Else
             sts = "Error occurred at " & ixLine & ".  Reason: " & Err.Description
             YSUtil_MsgBox(sts, vbOKOnly, "HideFaxNumber.ShowHideFaxOneContactMethodHidden")
